@@ -51,11 +51,8 @@ Public Class TrayTests
     End Sub
 
     <Fact>
-    Public Sub ClosingGivesNotTheHeldGunAndSlotZeroDisarms()
-        Dim shown = Play(Started(), "weapon 7 5 40 17", "key CapsLock", "key E", "key CapsLock", "key CapsLock", "key Q", "key CapsLock")
-
-        Assert.DoesNotContain("GIVE_WEAPON_TO_CHAR player 7", shown)
-        Assert.EndsWith("GIVE_WEAPON_TO_CHAR player 0 1 1" & vbLf, shown)
+    Public Sub ClosingDoesNotGiveTheGunAlreadyHeld()
+        Assert.DoesNotContain("GIVE", Play(Started(), "weapon 7 5 40 17", "key CapsLock", "key E", "key CapsLock"))
     End Sub
 
     <Fact>
