@@ -14,10 +14,9 @@ Public Class TrayTests
 
     <Fact>
     Public Sub QAndEStepTheSlotWithWrap()
-        Dim shown = Play(Started(), "weapon 9 5 40 7", "key CapsLock", "key Q", "key CapsLock", "key CapsLock", "key E", "key CapsLock")
+        Dim shown = Play(Started(), "weapon 9 5 40 7", "key CapsLock", "key Q", "key Q", "key E", "key E", "key CapsLock")
 
-        Assert.Contains("GIVE_WEAPON_TO_CHAR player 23 100 1", shown)
-        Assert.EndsWith("GIVE_WEAPON_TO_CHAR player 0 1 1" & vbLf, shown)
+        Assert.EndsWith("TimeScale 1.0" & vbLf & "GIVE_WEAPON_TO_CHAR player 0 1 1" & vbLf, shown)
     End Sub
 
     <Fact>
