@@ -179,29 +179,29 @@ ByVal lpAppName As String, _
         active_chk = ReadIniString("ACTIVE", "General", "")
         weapon_HUD_chk = ReadINI("Active_HGuns_HUD", "General", "")
         rld_chk = ReadIniString("Reload_Anim", "General", "")
-        ' Double.Parse follows the current culture and throws on text it cannot read. That stops
-        ' the constructor, so the whole script fails to start.
-        G0_shot_sp = Double.Parse(ReadIniString("Shot_speed", "G0_Anims", "1.0"))
-        G0_load_sp = Double.Parse(ReadIniString("Reload_shooting_speed", "G0_Anims", "1.0"))
+        ' Double.Parse reads the INI's dot-decimal text whatever the system culture, and throws on
+        ' text it cannot read. That stops the constructor, so the whole script fails to start.
+        G0_shot_sp = Double.Parse(ReadIniString("Shot_speed", "G0_Anims", "1.0"), Globalization.CultureInfo.InvariantCulture)
+        G0_load_sp = Double.Parse(ReadIniString("Reload_shooting_speed", "G0_Anims", "1.0"), Globalization.CultureInfo.InvariantCulture)
         ' The Double result is narrowed to Integer on assignment, so a fractional delay is
         ' rounded, e.g. "1500.6" becomes 1501. The value is later passed to Wait as milliseconds.
-        G0_load_delay = Double.Parse(ReadIniString("Reload_shooting_delay", "G0_Anims", "1"))
-        G0_rld_sp = Double.Parse(ReadIniString("Reload_idle_speed", "G0_Anims", "1.0"))
+        G0_load_delay = Double.Parse(ReadIniString("Reload_shooting_delay", "G0_Anims", "1"), Globalization.CultureInfo.InvariantCulture)
+        G0_rld_sp = Double.Parse(ReadIniString("Reload_idle_speed", "G0_Anims", "1.0"), Globalization.CultureInfo.InvariantCulture)
 
-        G1_shot_sp = Double.Parse(ReadIniString("Shot_speed", "G1_Anims", "1.0"))
-        G1_load_sp = Double.Parse(ReadIniString("Reload_shooting_speed", "G1_Anims", "1.0"))
-        G1_load_delay = Double.Parse(ReadIniString("Reload_shooting_delay", "G1_Anims", "1"))
-        G1_rld_sp = Double.Parse(ReadIniString("Reload_idle_speed", "G1_Anims", "1.0"))
+        G1_shot_sp = Double.Parse(ReadIniString("Shot_speed", "G1_Anims", "1.0"), Globalization.CultureInfo.InvariantCulture)
+        G1_load_sp = Double.Parse(ReadIniString("Reload_shooting_speed", "G1_Anims", "1.0"), Globalization.CultureInfo.InvariantCulture)
+        G1_load_delay = Double.Parse(ReadIniString("Reload_shooting_delay", "G1_Anims", "1"), Globalization.CultureInfo.InvariantCulture)
+        G1_rld_sp = Double.Parse(ReadIniString("Reload_idle_speed", "G1_Anims", "1.0"), Globalization.CultureInfo.InvariantCulture)
 
-        G2_shot_sp = Double.Parse(ReadIniString("Shot_speed", "G2_Anims", "1.0"))
-        G2_load_sp = Double.Parse(ReadIniString("Reload_shooting_speed", "G2_Anims", "1.0"))
-        G2_load_delay = Double.Parse(ReadIniString("Reload_shooting_delay", "G2_Anims", "1"))
-        G2_rld_sp = Double.Parse(ReadIniString("Reload_idle_speed", "G2_Anims", "1.0"))
+        G2_shot_sp = Double.Parse(ReadIniString("Shot_speed", "G2_Anims", "1.0"), Globalization.CultureInfo.InvariantCulture)
+        G2_load_sp = Double.Parse(ReadIniString("Reload_shooting_speed", "G2_Anims", "1.0"), Globalization.CultureInfo.InvariantCulture)
+        G2_load_delay = Double.Parse(ReadIniString("Reload_shooting_delay", "G2_Anims", "1"), Globalization.CultureInfo.InvariantCulture)
+        G2_rld_sp = Double.Parse(ReadIniString("Reload_idle_speed", "G2_Anims", "1.0"), Globalization.CultureInfo.InvariantCulture)
 
-        G3_shot_sp = Double.Parse(ReadIniString("Shot_speed", "G3_Anims", "1.0"))
-        G3_load_sp = Double.Parse(ReadIniString("Reload_shooting_speed", "G3_Anims", "1.0"))
-        G3_load_delay = Double.Parse(ReadIniString("Reload_shooting_delay", "G3_Anims", "1"))
-        G3_rld_sp = Double.Parse(ReadIniString("Reload_idle_speed", "G3_Anims", "1.0"))
+        G3_shot_sp = Double.Parse(ReadIniString("Shot_speed", "G3_Anims", "1.0"), Globalization.CultureInfo.InvariantCulture)
+        G3_load_sp = Double.Parse(ReadIniString("Reload_shooting_speed", "G3_Anims", "1.0"), Globalization.CultureInfo.InvariantCulture)
+        G3_load_delay = Double.Parse(ReadIniString("Reload_shooting_delay", "G3_Anims", "1"), Globalization.CultureInfo.InvariantCulture)
+        G3_rld_sp = Double.Parse(ReadIniString("Reload_idle_speed", "G3_Anims", "1.0"), Globalization.CultureInfo.InvariantCulture)
 
         G0_Ammo = Integer.Parse(ReadIniString("G0_Ammo", "Ammo_Config", "1"))
         G1_Ammo = Integer.Parse(ReadIniString("G1_Ammo", "Ammo_Config", "1"))
@@ -980,6 +980,7 @@ ByVal lpAppName As String, _
             Wait(140)
             de.Stop()
             de.Dispose()
+            aud_G0_Vol.Dispose()
 
         ElseIf Weapon_Bag = True Then
             Weapon_Bag = False
@@ -995,6 +996,7 @@ ByVal lpAppName As String, _
             Wait(140)
             de.Stop()
             de.Dispose()
+            aud_G0_Vol.Dispose()
             Wait(200)
             Weapon_select()
 
@@ -1022,6 +1024,7 @@ ByVal lpAppName As String, _
         Wait(452)
         de.Stop()
         de.Dispose()
+        aud_G0_Vol.Dispose()
 
     End Sub
     Private Sub Prev_Gun()
@@ -1044,6 +1047,7 @@ ByVal lpAppName As String, _
         Wait(452)
         de.Stop()
         de.Dispose()
+        aud_G0_Vol.Dispose()
 
     End Sub
 

@@ -16,6 +16,13 @@ Public Class ClipTests
         Assert.Equal(2, Count(shown, Clip(model, name, speed)))
     End Sub
 
+    <Fact>
+    Public Sub ShotSpeedIsReadAlikeUnderACommaDecimalCulture()
+        Dim shown = PlayIn("de_DE.UTF-8", Started(), "weapon 7 5 50 17", "object w_glock 1 0 0", "hold LButton", "tick")
+
+        Assert.Contains(Clip("w_glock", "G0_shot", "2.0"), shown)
+    End Sub
+
     <Theory>
     <InlineData(7, "w_glock", "G0_load", "0.4", 2000)>
     <InlineData(9, "w_eagle", "load2", "1.1", 2000)>

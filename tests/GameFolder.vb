@@ -25,8 +25,14 @@ Public Module GameFolder
 
     ''' <summary>Starts the game in folder, feeds it the inputs and returns what it shows.</summary>
     Public Function Play(ByVal folder As String, ByVal ParamArray inputs As String()) As String
+        Return PlayIn("C", folder, inputs)
+    End Function
+
+    ''' <summary>Play on a system whose culture LANG names.</summary>
+    Public Function PlayIn(ByVal lang As String, ByVal folder As String, ByVal ParamArray inputs As String()) As String
         Dim start As New ProcessStartInfo("mono", "scripts/Game.exe") With {.WorkingDirectory = folder, .UseShellExecute = False, .RedirectStandardInput = True, .RedirectStandardOutput = True}
         start.EnvironmentVariables("MONO_IOMAP") = "all"
+        start.EnvironmentVariables("LANG") = lang
         Using game = Process.Start(start)
             game.StandardInput.Write(String.Join(vbLf, inputs) & vbLf)
             game.StandardInput.Close()
