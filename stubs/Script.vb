@@ -85,7 +85,7 @@ Namespace GTA
         End Function
 
         Public Function GetValueFloat(ByVal name As String, ByVal category As String, ByVal def As Single) As Single
-            Return CSng(GetValueString(name, category, def))
+            Return Single.Parse(GetValueString(name, category, def.ToString(Globalization.CultureInfo.InvariantCulture)), Globalization.CultureInfo.InvariantCulture)
         End Function
 
         Public Function GetValueInteger(ByVal name As String, ByVal category As String, ByVal def As Integer) As Integer
