@@ -963,40 +963,39 @@ ByVal lpAppName As String, _
         G3_Current_ammo = G3_Ammo.ToString
 
         'call sound
-        Dim aud_G0 As New WaveFileReader(".\scripts\Gun_Anim\SND\PopUp.wav")
-        Dim aud_G0_Vol As New WaveChannel32(aud_G0)
-        Dim de As New DirectSoundOut
+        Dim sound As New WaveChannel32(New WaveFileReader(".\scripts\Gun_Anim\SND\PopUp.wav"))
+        Dim sound_Out As New DirectSoundOut
         ' Opening blocks the script for 240 ms (100 ms before the sound, 140 ms of playback) and
         ' halves time. Closing blocks 440 ms in all and only then applies the chosen slot through
         ' Weapon_select, so browsing alone changes no weapon.
         If Weapon_Bag = False Then
             Weapon_Bag = True
             guns_tray = 1
-            aud_G0_Vol.Volume = 0.7F
-            de.Init(aud_G0_Vol)
+            sound.Volume = 0.7F
+            sound_Out.Init(sound)
             Wait(100)
-            de.Play()
+            sound_Out.Play()
             Game.TimeScale = 0.5F
             Wait(140)
-            de.Stop()
-            de.Dispose()
-            aud_G0_Vol.Dispose()
+            sound_Out.Stop()
+            sound_Out.Dispose()
+            sound.Dispose()
 
         ElseIf Weapon_Bag = True Then
             Weapon_Bag = False
 
-            aud_G0_Vol.Volume = 0.7F
-            de.Init(aud_G0_Vol)
+            sound.Volume = 0.7F
+            sound_Out.Init(sound)
             Wait(100)
-            de.Play()
+            sound_Out.Play()
             guns_tray = 0
             ' Closing always restores TimeScale 1.0, which also undoes a slow-down set with the
             ' Left key. keyDown's press counter is not updated here.
             Game.TimeScale = 1.0F
             Wait(140)
-            de.Stop()
-            de.Dispose()
-            aud_G0_Vol.Dispose()
+            sound_Out.Stop()
+            sound_Out.Dispose()
+            sound.Dispose()
             Wait(200)
             Weapon_select()
 
@@ -1006,33 +1005,31 @@ ByVal lpAppName As String, _
     Private Sub Next_Gun()
         Prev_ = False
         Next_ = True
-        Dim aud_G0 As New WaveFileReader(".\scripts\Gun_Anim\SND\Next_Prev.wav")
-        Dim aud_G0_Vol As New WaveChannel32(aud_G0)
-        Dim de As New DirectSoundOut
+        Dim sound As New WaveChannel32(New WaveFileReader(".\scripts\Gun_Anim\SND\Next_Prev.wav"))
+        Dim sound_Out As New DirectSoundOut
         ' Slots run 0 to 4 and wrap: 4 goes to 0 here, and 0 goes to 4 in Prev_Gun. Slot 0 is no
         ' weapon, and slots 1 to 4 map to G0 to G3. Next_ and Prev_ choose which tray layout
         ' GraphicsEventHandler draws.
         Weapon_Slot = Weapon_Slot + 1
         If Weapon_Slot > 4 Then Weapon_Slot = 0
 
-        aud_G0_Vol.Volume = 0.8F
-        de.Init(aud_G0_Vol)
+        sound.Volume = 0.8F
+        sound_Out.Init(sound)
         ' Each step blocks the script for 552 ms (100 ms before the sound, 452 ms of playback),
         ' and nothing else in the script runs during that time.
         Wait(100)
-        de.Play()
+        sound_Out.Play()
         Wait(452)
-        de.Stop()
-        de.Dispose()
-        aud_G0_Vol.Dispose()
+        sound_Out.Stop()
+        sound_Out.Dispose()
+        sound.Dispose()
 
     End Sub
     Private Sub Prev_Gun()
         Prev_ = True
         Next_ = False
-        Dim aud_G0 As New WaveFileReader(".\scripts\Gun_Anim\SND\Next_Prev.wav")
-        Dim aud_G0_Vol As New WaveChannel32(aud_G0)
-        Dim de As New DirectSoundOut
+        Dim sound As New WaveChannel32(New WaveFileReader(".\scripts\Gun_Anim\SND\Next_Prev.wav"))
+        Dim sound_Out As New DirectSoundOut
 
         If Weapon_Slot > 0 Then
             Weapon_Slot = Weapon_Slot - 1
@@ -1040,14 +1037,14 @@ ByVal lpAppName As String, _
             Weapon_Slot = 4
         End If
 
-        aud_G0_Vol.Volume = 0.8F
-        de.Init(aud_G0_Vol)
+        sound.Volume = 0.8F
+        sound_Out.Init(sound)
         Wait(100)
-        de.Play()
+        sound_Out.Play()
         Wait(452)
-        de.Stop()
-        de.Dispose()
-        aud_G0_Vol.Dispose()
+        sound_Out.Stop()
+        sound_Out.Dispose()
+        sound.Dispose()
 
     End Sub
 
