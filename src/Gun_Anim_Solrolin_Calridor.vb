@@ -456,15 +456,7 @@ ByVal lpAppName As String, _
     ''' </summary>
     Public Sub load_Anim()
         If Player.Character.Weapons.Current = GTA.Weapon.HANDGUN_GLOCK Then
-            Dim chk_G0 As Integer
             If Player.Character.Weapons.Glock.AmmoInClip = 0 AndAlso Player.Character.Weapons.Glock.Ammo > 0 Then
-                chk_G0 = 1
-            Else
-                chk_G0 = 0
-            End If
-
-
-            If chk_G0 = 1 Then
                 If Not Exists(animSet) Then
                     animSet = New AnimationSet(AnimSet_Weapons)
                     GTA.Native.Function.Call("request_anims", AnimSet_Weapons)
@@ -497,14 +489,7 @@ ByVal lpAppName As String, _
             End If
         ElseIf Player.Character.Weapons.Current = GTA.Weapon.Handgun_DesertEagle Then
 
-            Dim chk_G1 As Integer
             If Player.Character.Weapons.DesertEagle.AmmoInClip = 0 AndAlso Player.Character.Weapons.DesertEagle.Ammo > 0 Then
-                chk_G1 = 1
-            Else
-                chk_G1 = 0
-            End If
-
-            If chk_G1 = 1 Then
 
                 If Not Exists(animSet) Then
                     animSet = New AnimationSet(AnimSet_Weapons)
@@ -535,14 +520,7 @@ ByVal lpAppName As String, _
             End If
         ElseIf Player.Character.Weapons.Current = GTA.Weapon.HANDGUN_COMBAT_PISTOL Then
 
-            Dim chk_G2 As Integer
             If Player.Character.Weapons.Current.AmmoInClip = 0 AndAlso Player.Character.Weapons.Current.Ammo > 0 Then
-                chk_G2 = 1
-            Else
-                chk_G2 = 0
-            End If
-
-            If chk_G2 = 1 Then
 
                 If Not Exists(animSet) Then
                     animSet = New AnimationSet(AnimSet_Weapons)
@@ -580,15 +558,7 @@ ByVal lpAppName As String, _
         ElseIf Player.Character.Weapons.Current = GTA.Weapon.HANDGUN_CAL50 Then
 
 
-            Dim chk_G3 As Integer
             If Player.Character.Weapons.Current.AmmoInClip = 0 AndAlso Player.Character.Weapons.Current.Ammo > 0 Then
-                chk_G3 = 1
-            Else
-                chk_G3 = 0
-            End If
-
-
-            If chk_G3 = 1 Then
 
                 If Not Exists(animSet) Then
                     animSet = New AnimationSet(AnimSet_Weapons)
@@ -633,11 +603,10 @@ ByVal lpAppName As String, _
     End Sub
 
     Public Sub Reload_Anim()
-        Dim ammoClip As Integer = Player.Character.Weapons.Current.AmmoInClip
         ' Nothing plays when the clip is already full or total ammo is 1 or less. For example,
         ' with MaxAmmoInClip 17 and AmmoInClip 17 it returns at once. The check reads the current
         ' weapon before the type tests below, so it also runs when a non-handgun is held.
-        If Player.Character.Weapons.Current.MaxAmmoInClip = ammoClip OrElse Player.Character.Weapons.Current.Ammo <= 1 Then Exit Sub
+        If Player.Character.Weapons.Current.MaxAmmoInClip = Player.Character.Weapons.Current.AmmoInClip OrElse Player.Character.Weapons.Current.Ammo <= 1 Then Exit Sub
 
         If Player.Character.Weapons.Current = GTA.Weapon.HANDGUN_GLOCK Then
 
@@ -1054,13 +1023,13 @@ ByVal lpAppName As String, _
         ' moves it. The text gets a black copy 2 px down and right as a shadow.
         e.Graphics.DrawRectangle(530.0F, y + 11, 1200.0F, 20.0F, Color.FromArgb(100, 0, 0, 0))
 
-        e.Graphics.DrawText(text, x + CInt(2), y + CInt(2), Color.Black)
+        e.Graphics.DrawText(text, x + 2, y + 2, Color.Black)
         e.Graphics.DrawText(text, x, y, Color.Yellow)
     End Sub
 
     Private Sub drawTextWithEffect2(ByVal e As GraphicsEventArgs, ByVal text As String, ByVal x As Double, ByVal y As Double)
 
-        e.Graphics.DrawText(text, x + CInt(2), y + CInt(2), Color.Black)
+        e.Graphics.DrawText(text, x + 2, y + 2, Color.Black)
         e.Graphics.DrawText(text, x, y, Color.Yellow)
     End Sub
 
@@ -1143,8 +1112,7 @@ ByVal lpAppName As String, _
         ' An empty file is created only when none exists. The ReadINI call in the constructor runs
         ' before this, so on a first run it returns its default.
         If Not System.IO.File.Exists(iniFile) Then
-            Dim sw As IO.StreamWriter = System.IO.File.CreateText(iniFile)
-            sw.Dispose()
+            System.IO.File.CreateText(iniFile).Dispose()
             Wait(100)
         End If
     End Sub
@@ -1387,8 +1355,7 @@ ByVal lpAppName As String, _
         If e.Command = "g3speed" Then
             ' Shows G3_rld_sp as parsed at startup, so INI edits made since then are not
             ' reflected.
-            Dim str As String = CStr(G3_rld_sp.ToString)
-            msgEx(str, 2000)
+            msgEx(G3_rld_sp.ToString, 2000)
         End If
 
     End Sub
