@@ -781,7 +781,7 @@ ByVal lpAppName As String, _
     End Sub
 
 
-    Private Sub keyDown(ByVal sender As Object, ByVal e As GTA.KeyEventArgs) Handles MyBase.KeyDown
+    Private Sub general_keyDown(ByVal sender As Object, ByVal e As GTA.KeyEventArgs) Handles MyBase.KeyDown
 
         If active Then
 
@@ -959,7 +959,7 @@ ByVal lpAppName As String, _
             sound_Out.Play()
             guns_tray = 0
             ' Closing always restores TimeScale 1.0, which also undoes a slow-down set with the
-            ' Left key. keyDown's press counter is not updated here.
+            ' Left key. general_keyDown's press counter is not updated here.
             Game.TimeScale = 1.0F
             Wait(140)
             sound_Out.Stop()
