@@ -1,4 +1,4 @@
-' Jobs 2, 3 and 4: the shot, slide-lock and reload clips on the held handgun's objects.
+' The shot, slide-lock and reload clips on the held handgun's objects.
 Public Class ClipTests
     Private Shared Function Clip(ByVal model As String, ByVal name As String, ByVal speed As String) As String
         Return "PLAY_OBJECT_ANIM " & model & " " & name & " Weapon_Anim 1000.0 0 1" & vbLf &

@@ -1,4 +1,4 @@
-' Jobs 9 to 12: slow motion, the console commands and XControls.
+' Slow motion, the console commands and XControls.
 Public Class ConsoleTests
     Private Const Message As String = "PRINT_STRING_WITH_LITERAL_STRING_NOW STRING "
 

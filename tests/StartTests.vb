@@ -1,4 +1,4 @@
-' Job 1: start and settings.
+' The start and its settings.
 Public Class StartTests
     Private Const Defaults As String = "[General]\nACTIVE=true\nReload_Anim=true\nActive_HGuns_HUD=True\n" &
         "[G0_Anims]\nShot_speed=2.0\nReload_shooting_speed=0.4\nReload_shooting_delay=2000\nReload_idle_speed=0.5\n" &

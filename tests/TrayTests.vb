@@ -1,4 +1,4 @@
-' Jobs 5 to 8: the handgun tray and the ammo kept in the INI.
+' The handgun tray and the ammo kept in the INI.
 Public Class TrayTests
     Private Const Sprite As String = " 300.0 250.0 0.0 96ffffff" & vbLf
 
